@@ -50,6 +50,7 @@ Partial Public Class Drill
 
         Dim cCollAlreadyTreatedID As New ArrayList
         m_cHoleShapes = New ArrayList
+        m_cListLinkedID = New List(Of Integer)
         Try
             If m_cCollTShapeDrill.Count > 0 Then
                 m_cLblDrillCount.Text = m_cCollTShapeDrill.Count
@@ -232,7 +233,7 @@ Partial Public Class Drill
         For lIndex As Integer = 0 To objTShapesToDrill.Length - 1
             Dim objTShape As Object = objTShapesToDrill(lIndex)
             If Not objTShape Is Nothing Then
-                GARDENIAHardwareApplyHolesToElement(objTShape, objTShapeDrilling)
+                SollaTraApplyHolesToElement(objTShape, objTShapeDrilling)
             End If
         Next
     End Sub

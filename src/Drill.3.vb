@@ -72,6 +72,12 @@ Partial Public Class Drill
 
     End Function
 
+    'The drilling ID that a hole carries, as RemoveOldestDrillHoles reads it; "" when it has none
+    Private Function GetIDData(ByVal objIShape As Object) As String
+        If objIShape.Components(eyeShapeComponentTypes.triVariable).Count = 0 Then Return ""
+        Return "" & objIShape.Components(eyeShapeComponentTypes.triVariable).Item(1).Variable(eyeVariableComponentVariables.triName, 111).Value
+    End Function
+
     Private Sub RemoveUnusedDrillShapesFromAssembly(pChildShapes As Object, strID As String)
         If Not pChildShapes Is Nothing Then
             Dim nChildCount As Integer
@@ -135,7 +141,7 @@ Partial Public Class Drill
 
         ' The chosen element is drilled first, and its result is both the return value and an
         ' argument to ApplyDrillsToParts.
-        ApplyDrills = GARDENIAHardwareApplyHolesToElement(cTShapeToDrill, cHWTShape)
+        ApplyDrills = SollaTraApplyHolesToElement(cTShapeToDrill, cHWTShape)
 
         objCTShapeTopAssembly = Nothing
         Err.Clear()

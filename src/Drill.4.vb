@@ -47,7 +47,7 @@ Partial Public Class Drill
                         ' lTSID stays 0 when no drilling shape is given.
                         If pChildShapes.Item(i).TSID <> lTSID Then
                             ' iCnt is ByRef, so the count accumulates across all recursion levels.
-                            iCnt = iCnt + GARDENIAHardwareApplyHolesToElement(pChildShapes.Item(i), cHWTShape)
+                            iCnt = iCnt + SollaTraApplyHolesToElement(pChildShapes.Item(i), cHWTShape)
                         End If
 
                     End If

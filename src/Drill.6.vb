@@ -99,6 +99,27 @@ Partial Public Class Drill
 
         End Try
     End Sub
+    ' A door or a drawer is a group whose first variable component's (triName, 1) is "Door" or
+    ' "Drawer". Closing puts its turn or its pull-out, held in its position component, back to 0.
+    Private Sub CloseAllDoorsInTheAssembly(ByVal objTShape As Object)
+        CloseMovingGroups(objTShape, "Door", IronCADCOMInterop.EyePositionAndAnchorComponentVariables.triRotationAngle)
+    End Sub
+    Private Sub CloseAllDrawersInTheAssembly(ByVal objTShape As Object)
+        CloseMovingGroups(objTShape, "Drawer", IronCADCOMInterop.EyePositionAndAnchorComponentVariables.triPullOut)
+    End Sub
+    Private Sub CloseMovingGroups(ByVal objTShape As Object, ByVal strKind As String, ByVal lVariable As Integer)
+        For i As Integer = 1 To objTShape.ChildShapes.Count
+            Dim objTChild As Object = objTShape.ChildShapes.Item(i)
+            If objTChild.instanceshape.type = IronCADCOMInterop.EyeShapeTypes.triGroupShape Then
+                If objTChild.instanceshape.Components(IronCADCOMInterop.EyeShapeComponentTypes.triVariable).Count > 0 Then
+                    If objTChild.instanceshape.Components(IronCADCOMInterop.EyeShapeComponentTypes.triVariable).Item(1).Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 1).Value = strKind Then
+                        objTChild.instanceshape.Components(IronCADCOMInterop.EyeShapeComponentTypes.triPosition).Item(1).Variable(lVariable).Value = 0
+                    End If
+                End If
+                CloseMovingGroups(objTChild, strKind, lVariable)
+            End If
+        Next
+    End Sub
     Private Function getDrillType(ByVal objTDrillShape As Object) As Integer
         Dim iDrillType As Integer = 0
 
@@ -219,6 +240,12 @@ Partial Public Class Drill
 
         Next
 
+    End Sub
+    'Suppresses every drilling shape under pChildShapes once the holes are made
+    Private Sub SuppressDrillingElements(ByVal pChildShapes As Object)
+        For Each objTDrill As Object In getArrayOfDrillingTShapes(pChildShapes, New ArrayList)
+            objTDrill.instanceshape.suppressed = True
+        Next
     End Sub
     Private Sub deleteDrillHoles(ByVal pChildShapes As Object)
 

@@ -152,6 +152,45 @@ Partial Public Class Drill
     End Sub
 
 
+    'Every drill hole's tree shape under pChildShapes, through groups and compounds, changing nothing
+    Private Sub getAllDrillHoles(ByVal pChildShapes As Object, ByVal cArrayHoles As ArrayList)
+        Dim i As Integer
+        For i = 1 To pChildShapes.Count
+            If pChildShapes.Item(i).InstanceShape.Type = triGroupShape Or pChildShapes.Item(i).InstanceShape.Type = triCompoundShape Then
+                getAllDrillHoles(pChildShapes.Item(i).ChildShapes, cArrayHoles)
+            ElseIf pChildShapes.Item(i).InstanceShape.Type > 0 Then
+                If isShapeAnHoleDrill(pChildShapes.Item(i)) Then cArrayHoles.Add(pChildShapes.Item(i))
+            End If
+        Next
+    End Sub
+
+
+    'A drilling shape: the counterpart of isShapeAnHoleDrill
+    Private Function isShapeADrill(ByVal objTreeShape As Object) As Boolean
+        Dim isDrill As Boolean = False
+        Dim objIShape As Object
+        objIShape = objTreeShape.instanceshape
+
+        Dim _name As String = objIShape.name
+        _name = _name.ToUpper
+        _name = _name.Replace("#1", "")
+        _name = _name.Replace("#2", "")
+        _name = _name.Replace("#3", "")
+
+        If _name.StartsWith("HWDRILL") Or _name.StartsWith("HW_DRILL") Then
+            If objIShape.Components(triVariable).Count > 0 Then
+                Dim objComp As Object
+                objComp = objIShape.Components(triVariable).Item(1)
+                If objComp.Variable(triName, 1).Value = "HWDrill" Or _
+                    objComp.Variable(triName, 1).Value = "PRODrill" Then isDrill = True
+            End If
+        End If
+
+        Return isDrill
+
+    End Function
+
+
     Private Function isShapeAnHoleDrill(ByVal objTreeShape As Object) As Boolean
         Dim isHole As Boolean = False
         Dim objIShape As Object
@@ -180,6 +219,16 @@ Partial Public Class Drill
 
         Return isHole
 
+    End Function
+
+
+    Private Function IsAssemblyHW(ByVal objIShape As Object) As Boolean
+        Dim isHW As Boolean = False
+        If objIShape.Components(triVariable).Count > 0 Then
+            Dim objComp As Object = objIShape.Components(triVariable).Item(1)
+            If objComp.Variable(triName, 1).Value = "Hardware Assembly" Or objComp.Variable(triName, 1).Value = "HWAssembly" Then isHW = True
+        End If
+        Return isHW
     End Function
 
 

@@ -81,6 +81,22 @@ Partial Public Class Drill
         End If
 
     End Sub
+    'Undoes verifyChildrenFeatures: each renamed shape gets its name back and is unsuppressed, with its children
+    Private Sub UnsuppressInvalidElements(ByVal pChildShapes As Object)
+        For i As Integer = 1 To pChildShapes.Count
+            Dim objTShape As Object = pChildShapes.Item(i)
+            Dim strName As String = objTShape.instanceshape.name
+            If strName.Contains("_SuppressedByIPRODrill_") Then
+                objTShape.instanceshape.name = strName.Replace("_SuppressedByIPRODrill_", "")
+                For j As Integer = 1 To objTShape.childshapes.count
+                    objTShape.childshapes.item(j).instanceshape.suppressed = False
+                Next
+                objTShape.instanceshape.suppressed = False
+            ElseIf objTShape.instanceshape.type = EyeShapeTypes.triGroupShape Or objTShape.instanceshape.type = EyeShapeTypes.triCompoundShape Then
+                UnsuppressInvalidElements(objTShape.ChildShapes)
+            End If
+        Next
+    End Sub
     Private Sub verifyChildrenFeatures(ByVal objTPartToDrill As Object)
 
         Dim bCheck As Boolean = False

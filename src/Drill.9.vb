@@ -70,6 +70,11 @@ Partial Public Class Drill
 
     End Function
 
+    'The tree shape of an element: the inverse of XFormTShapeToIZElement
+    Private Function XFormIZElementToTShape(ByVal cIZElement As interop.ICApiIronCAD.IZElement) As Object
+        Return findTShapeInScene(m_objPage.shape.ChildShapes, cIZElement.Id)
+    End Function
+
     Private Sub setDrillPosition(ByVal objTreePartToDrill As Object, ByVal objTreeDrillingShape As Object,
             ByRef objPos As ICPosition)
 
@@ -161,6 +166,15 @@ Partial Public Class Drill
         cICM4d.Value(3, 3) = cIZMOld.Data(15)
 
         Return cICM4d
+    End Function
+
+    Private Function GetGlobalMtrxOfShape(ByVal objTShape As Object) As ICMatrix4d
+        Return GetGlobalMatrixOfElement(XFormTShapeToIZElement(objTShape))
+    End Function
+
+    'The placement of the shape in its parent
+    Private Function GetAnchorMtrx(ByVal objIShape As Object) As ICMatrix4d
+        Return GetICMtrxTransformToParent(objIShape)
     End Function
 
     Private Sub printMatrix(ByVal cMtrx As ICAOCommon.ICMatrix4d, Optional ByVal strName As String = "")
@@ -256,6 +270,40 @@ Partial Public Class Drill
 
         Return cICMtrx
 
+    End Function
+
+    ''' <summary>
+    ''' Puts into the part one hole for each drilling shape under the drilling part, and returns how
+    ''' many it put; none when bApply is False. The holes are created suppressed: the callers
+    ''' unsuppress m_cHoleShapes.
+    ''' </summary>
+    Private Function ApplyHolesToElement(ByVal objTPartToDrill As Object, ByVal objTDrillingPart As Object, ByVal bApply As Boolean) As Integer
+        Dim lCount As Integer = 0
+        If Not bApply Then Return 0
+
+        For Each objTDrill As Object In getArrayOfDrillingTShapes(objTDrillingPart.ChildShapes, New ArrayList)
+            'A drill that does not reach the part is passed over only while overlapping is evaluated;
+            'otherwise the no-face check removes its hole afterwards
+            If EvaluateOverlapping AndAlso Not IsThereInterference(objTDrill, objTPartToDrill) Then
+                Continue For
+            End If
+
+            Dim objTHole As Object = objTPartToDrill.AddSubtractFeature(objTDrill, setDrillPositionNew(objTPartToDrill, objTDrill))
+            objTHole.instanceshape.suppressed = True
+            objTHole.instanceshape.name = "hole_" & objTDrill.instanceshape.name
+
+            Dim objDrillComp As Object = objTDrill.instanceshape.Components(EyeShapeComponentTypes.triVariable).Item(1)
+            Dim objHoleComp As Object = objTHole.instanceshape.Components(EyeShapeComponentTypes.triVariable).Item(1)
+            objHoleComp.Variable(EyeVariableComponentVariables.triName, 1).Value = objDrillComp.Variable(EyeVariableComponentVariables.triName, 1).Value & "Hole"
+            objHoleComp.Variable(EyeVariableComponentVariables.triNumber, 0).Value = objTDrillingPart.tsid
+            objHoleComp.Variable(EyeVariableComponentVariables.triName, 111).Value = m_strIDDrilling
+
+            m_cHoleShapes.Add(objTHole)
+            m_lCntHoles += 1
+            lCount += 1
+        Next
+
+        Return lCount
     End Function
 
     Private Function SollaTraApplyHolesToElement(ByVal objTPartToDrill As Object, ByVal objTDrillingPart As Object) As Integer

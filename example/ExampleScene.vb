@@ -1,0 +1,42 @@
+Imports IronCADCOMInterop
+
+''' <summary>
+''' The example's scene in the host stand-in, which the tests build on too.
+''' </summary>
+Public Class ExampleScene
+
+    Public ReadOnly App As New HostApplication
+    Public ReadOnly Cabinet, Side, DoorPanel, HingePart As HostShape
+
+    ' A cabinet of panels with a door and a hinge, whose drilling shapes reach into the left side
+    ' and the door panel; its third drilling shape reaches nothing.
+    Public Sub New()
+        Cabinet = App.ActivePage.Shape.AddGroup("Cabinet")
+        Side = AddPanel(Cabinet, "Left side", 0, 0, 0, 18, 500, 700)
+        AddPanel(Cabinet, "Right side", 582, 0, 0, 18, 500, 700)
+        AddPanel(Cabinet, "Bottom", 18, 0, 0, 564, 500, 18)
+        Dim cDoor As HostShape = Cabinet.AddGroup("Door").MoveTo(0, -20, 0)
+        cDoor.AddVariableComponent().Variable(EyeVariableComponentVariables.triName, 1).Value = "Door"
+        DoorPanel = AddPanel(cDoor, "Door panel", 0, 0, 0, 600, 20, 700)
+
+        Dim cHinge As HostShape = Cabinet.AddGroup("Hinge").MoveTo(18, 0, 590)
+        cHinge.AddVariableComponent().Variable(EyeVariableComponentVariables.triName, 1).Value = "HWAssembly"
+        cHinge.AttributeMgr.CreateAttributeSet("SollaTra")
+        HingePart = cHinge.AddPart("Hinge")
+        HingePart.AddSolid("Body", 30, 30, 10).MoveTo(0, 5, 10)
+        AddDrill(HingePart, "HWDRILL_1", -8, 15, 10, 10, 10, 10)
+        AddDrill(HingePart, "HWDRILL_2", 7, -12, 5, 20, 15, 20)
+        AddDrill(HingePart, "HWDRILL_3", 42, 20, 10, 8, 8, 8)
+    End Sub
+
+    Public Shared Function AddPanel(ByVal cParent As HostShape, ByVal strName As String, ByVal dX As Double, ByVal dY As Double, ByVal dZ As Double, ByVal dSizeX As Double, ByVal dSizeY As Double, ByVal dSizeZ As Double) As HostShape
+        Dim cPanel As HostShape = cParent.AddPart(strName).MoveTo(dX, dY, dZ)
+        cPanel.AddSolid("Board", dSizeX, dSizeY, dSizeZ)
+        Return cPanel
+    End Function
+
+    Public Shared Sub AddDrill(ByVal cPart As HostShape, ByVal strName As String, ByVal dX As Double, ByVal dY As Double, ByVal dZ As Double, ByVal dSizeX As Double, ByVal dSizeY As Double, ByVal dSizeZ As Double)
+        cPart.AddSolid(strName, dSizeX, dSizeY, dSizeZ).MoveTo(dX, dY, dZ).AddVariableComponent().Variable(EyeVariableComponentVariables.triName, 1).Value = "HWDrill"
+    End Sub
+
+End Class
