@@ -39,4 +39,23 @@ Public Class ExampleScene
         cPart.AddSolid(strName, dSizeX, dSizeY, dSizeZ).MoveTo(dX, dY, dZ).AddVariableComponent().Variable(EyeVariableComponentVariables.triName, 1).Value = "HWDrill"
     End Sub
 
+    ''' <summary>Every hole in the scene as "part: hole at (x, y, z)", with its global place in mm.</summary>
+    Public Function AllHoles() As List(Of String)
+        Dim cHoles As New List(Of String)
+        CollectHoles(App.ActivePage.Shape, cHoles)
+        Return cHoles
+    End Function
+
+    Private Shared Sub CollectHoles(ByVal cShape As HostShape, ByVal cHoles As List(Of String))
+        For i As Integer = 1 To cShape.ChildShapes.Count
+            Dim cChild As HostShape = cShape.ChildShapes.Item(i)
+            If cChild.Name.StartsWith("hole_") Then
+                Dim dX, dY, dZ As Double
+                cChild.GetTransformToGlobal().GetTranslation(dX, dY, dZ)
+                cHoles.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "{0}: {1} at ({2:0.###}, {3:0.###}, {4:0.###})", cShape.Name, cChild.Name, dX * 1000, dY * 1000, dZ * 1000))
+            End If
+            CollectHoles(cChild, cHoles)
+        Next
+    End Sub
+
 End Class

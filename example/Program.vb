@@ -27,7 +27,7 @@ Module Program
             Case "remove-holes", "remove-holes-of"
                 cDrill.StartDrillElaborationToTShape(cRoot)
                 PumpUntilDialogGone()
-                PrintHoles(cRoot)
+                PrintHoles(cScene)
                 Console.WriteLine("-- removing --")
                 If args(0) = "remove-holes" Then
                     cDrill.RemoveDrillHoles(cRoot)
@@ -53,8 +53,14 @@ Module Program
         End Select
 
         PumpUntilDialogGone()
-        If PrintHoles(cRoot) = 0 Then Console.WriteLine("no holes")
+        PrintHoles(cScene)
         If args(0).StartsWith("drill") Then Console.WriteLine("NumHoles: " & cDrill.NumHoles)
+    End Sub
+
+    Private Sub PrintHoles(ByVal cScene As ExampleScene)
+        Dim cHoles As List(Of String) = cScene.AllHoles()
+        If cHoles.Count = 0 Then Console.WriteLine("no holes")
+        cHoles.ForEach(AddressOf Console.WriteLine)
     End Sub
 
     Private Sub PumpUntilDialogGone()
@@ -63,22 +69,6 @@ Module Program
             Threading.Thread.Sleep(20)
         Loop
     End Sub
-
-    ' Each part's holes with their global place in mm.
-    Private Function PrintHoles(ByVal cShape As HostShape) As Integer
-        Dim lCount As Integer = 0
-        For i As Integer = 1 To cShape.ChildShapes.Count
-            Dim cChild As HostShape = cShape.ChildShapes.Item(i)
-            If cChild.Name.StartsWith("hole_") Then
-                Dim dX, dY, dZ As Double
-                cChild.GetTransformToGlobal().GetTranslation(dX, dY, dZ)
-                Console.WriteLine(String.Format("{0}: {1} at ({2:0.###}, {3:0.###}, {4:0.###})", cShape.Name, cChild.Name, dX * 1000, dY * 1000, dZ * 1000))
-                lCount += 1
-            End If
-            lCount += PrintHoles(cChild)
-        Next
-        Return lCount
-    End Function
 
     ' units <mm|cm|m|in|ft|yd> <g|kg|oz|lb> <deg|rad> <value>
     Private Sub PrintUnits(ByVal args As String(), ByVal cDoc As HostDoc)

@@ -19,7 +19,7 @@ Partial Public Class Drill
     Private m_lCntHoles As Long
     Private m_dlgDrillStatus As dlgDrillStatus
     Private m_cCollTShapeDrill As Collection = New Collection
-    Private m_cHoleShapes As ArrayList
+    Private m_cHoleShapes As ArrayList = New ArrayList
     Private m_objDrillHolesCreated() As Object
     Private m_strIDDrilling As String
     Private m_cListLinkedID As List(Of Integer)
