@@ -278,8 +278,8 @@ Partial Public Class Drill
     ''' unsuppress m_cHoleShapes.
     ''' </summary>
     Private Function ApplyHolesToElement(ByVal objTPartToDrill As Object, ByVal objTDrillingPart As Object, ByVal bApply As Boolean) As Integer
-        Dim lCount As Integer = 0
         If Not bApply Then Return 0
+        Dim lCount As Integer = 0
 
         For Each objTDrill As Object In getArrayOfDrillingTShapes(objTDrillingPart.ChildShapes, New ArrayList)
             'A drill that does not reach the part is passed over only while overlapping is evaluated;

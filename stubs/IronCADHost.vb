@@ -83,7 +83,7 @@ Namespace IronCADCOMInterop
     End Class
 
     Public Class HostDoc
-        Implements IZSceneDoc, IZSceneDocUtility, IZSceneDocProperty
+        Implements IZSceneDoc, IZSceneDocProperty
 
         Private ReadOnly m_cApp As HostApplication
 
@@ -97,10 +97,6 @@ Namespace IronCADCOMInterop
 
         Public Function GetFirstChild() As IZElement Implements IZSceneDoc.GetFirstChild
             Return m_cApp.ActivePage.Shape
-        End Function
-
-        Public Function GetElementById(ByVal lId As Integer) As IZElement Implements IZSceneDocUtility.GetElementById
-            Return m_cApp.ActivePage.Shape.Find(lId)
         End Function
     End Class
 
@@ -217,14 +213,6 @@ Namespace IronCADCOMInterop
             Return cFeature
         End Function
 
-        Friend Function Find(ByVal lId As Integer) As HostShape
-            If TSID = lId Then Return Me
-            For Each cChild As HostShape In m_cChildren
-                Dim cFound As HostShape = cChild.Find(lId)
-                If cFound IsNot Nothing Then Return cFound
-            Next
-            Return Nothing
-        End Function
 #End Region
 
 #Region "Tree shape and instance shape"
