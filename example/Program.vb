@@ -2,7 +2,6 @@
 ' calls the entry point that the first argument names, pumps window messages until the status
 ' dialog is gone (as the host's message loop would) and prints what the job produced.
 Imports IronCADCOMInterop
-Imports interop.ICApiIronCAD
 Imports SolraVex
 
 Module Program

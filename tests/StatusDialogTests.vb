@@ -9,11 +9,11 @@ Public Class StatusDialogTests
 
         Dim cDialog As dlgDrillStatus = StatusDialog()
         Assert.AreEqual("1", cDialog.lblDrillingElms.Text)
-        Assert.AreEqual(Resource("SN_DRILLCREATED"), cDialog.lblDrillCount.Text)
+        Assert.AreEqual(Global.SolraVex.My.Resources.SN_DRILLCREATED, cDialog.lblDrillCount.Text)
         Assert.IsTrue(cDialog.lblHolesLabel.Visible)
         Assert.AreEqual("2", cDialog.lblHoles.Text)
         Assert.AreEqual(cDialog.ProgressBar.Maximum, cDialog.ProgressBar.Value)
-        Assert.AreEqual(Resource("SN_CLOSE"), cDialog.btnCancel.Text)
+        Assert.AreEqual(Global.SolraVex.My.Resources.SN_CLOSE, cDialog.btnCancel.Text)
         Assert.IsFalse(cDrill.PRODrillIsWorking)
 
         Dim dtEnd As Date = Now.AddSeconds(10)
@@ -42,7 +42,7 @@ Public Class StatusDialogTests
         Assert.IsEmpty(m_cScene.AllHoles())
         Assert.IsFalse(cDrill.PRODrillIsWorking)
         Dim cDialog As dlgDrillStatus = StatusDialog()
-        Assert.AreEqual(Resource("SN_CLOSE"), cDialog.btnCancel.Text)
+        Assert.AreEqual(Global.SolraVex.My.Resources.SN_CLOSE, cDialog.btnCancel.Text)
         cDialog.btnCancel.PerformClick()
         Assert.IsNull(StatusDialog())
     End Sub
@@ -55,7 +55,7 @@ Public Class StatusDialogTests
 
         Dim cDialog As dlgDrillStatus = StatusDialog()
         Assert.IsTrue(cDialog.lblAcisPart.Visible)
-        Assert.AreEqual(Resource("SN_ACISPARTFOUND"), cDialog.ErrorProvider.GetError(cDialog.lblAcisPart))
+        Assert.AreEqual(Global.SolraVex.My.Resources.SN_ACISPARTFOUND, cDialog.ErrorProvider.GetError(cDialog.lblAcisPart))
         cDialog.Close()
     End Sub
 

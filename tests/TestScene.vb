@@ -28,8 +28,4 @@ Friend Module TestScene
         Return Enumerable.Range(1, cScene.HingePart.ChildShapes.Count).Select(Function(i) cScene.HingePart.ChildShapes.Item(i)).Where(Function(c) c.Name.StartsWith("HWDRILL"))
     End Function
 
-    Public Function Resource(ByVal strName As String) As String
-        Return Global.SolraVex.My.Resources.ResourceManager.GetString(strName)
-    End Function
-
 End Module
