@@ -51,6 +51,7 @@ Partial Public Class Drill
         Dim cCollAlreadyTreatedID As New ArrayList
         m_cHoleShapes = New ArrayList
         m_cListLinkedID = New List(Of Integer)
+        Dim bDrillFailed As Boolean = False
         Try
             If m_cCollTShapeDrill.Count > 0 Then
                 m_cLblDrillCount.Text = m_cCollTShapeDrill.Count
@@ -67,6 +68,7 @@ Partial Public Class Drill
                 Dim cTShapeIZelement As IZElement = XFormTShapeToIZElement(objTShape)
 
                 If cTShapeIZelement.GetStateStatus(eZElementState.Z_SUPPRESSED) Then ' è soppresso ike parametrico e non è in distinta
+                    TerminateDrill(cCollAlreadyManagedParts)
                     Exit Sub
                 End If
                 Application.DoEvents()
@@ -183,11 +185,11 @@ Partial Public Class Drill
             End If
 
         Catch ex As Exception
-
+            bDrillFailed = True
         End Try
 
-        ' Any error in the drilling loop is swallowed by the catch above, so this final status
-        ' update and TerminateDrill still run.
+        ' An error in the drilling loop is caught above, so this final status update and
+        ' TerminateDrill still run, but the old holes are then kept.
         Dim k As Integer = 0
 
         ' Because k is checked after it is incremented, the body runs exactly twice, with k at 0
@@ -207,8 +209,8 @@ Partial Public Class Drill
 
 
         ' Runs only after every drilling shape has been applied. Both interrupt paths return
-        ' earlier, so an interrupted run never gets here.
-        RemoveOldestDrillHoles(cPartShapes)
+        ' earlier, so an interrupted run never gets here, and a failed run skips it.
+        If Not bDrillFailed Then RemoveOldestDrillHoles(cPartShapes)
 
         m_clblStatus.Text = My.Resources.SN_UPDATING
         m_clblStatus.Owner.Refresh()

@@ -286,7 +286,8 @@ Partial Public Class Drill
         m_cHoleShapes = New ArrayList
 
         ' An exception anywhere in the drilling loop abandons the remaining shapes. The
-        ' unsuppress, removal and TerminateDrill steps below still run.
+        ' unsuppress and TerminateDrill steps below still run; the old holes are then kept.
+        Dim bDrillFailed As Boolean = False
         Try
             'Set up progress bar
             If m_cCollTShapeDrill.Count > 0 Then
@@ -460,7 +461,7 @@ Partial Public Class Drill
 
 
         Catch ex As Exception
-
+            bDrillFailed = True
         End Try
 
 
@@ -478,7 +479,7 @@ Partial Public Class Drill
         ' Unsuppression covers every top-level shape of the page, not only the children of
         ' objTShape.
         UnsuppressInvalidElements(m_objPage.shape.ChildShapes)
-        RemoveOldestDrillHoles(pChildShapes)
+        If Not bDrillFailed Then RemoveOldestDrillHoles(pChildShapes)
 
 
         m_clblStatus.Text = My.Resources.SN_UPDATING

@@ -194,14 +194,12 @@ Partial Public Class Drill
         dYMaxTS2 = Math.Round(Math.Max(bxBounding2.BoundPoint1.Y, bxBounding2.BoundPoint2.Y), 3)
         dZMaxTS2 = Math.Round(Math.Max(bxBounding2.BoundPoint1.Z, bxBounding2.BoundPoint2.Z), 3)
 
-        ' Two boxes count as interfering when, on every axis, a min or max of one box lies inside
-        ' the other's range; this block tests box 1's ends against box 2, the next the reverse.
-        ' Example on X: box 1 [0,10], box 2 [2,5] fails here since neither 0 nor 10 is inside
-        ' [2,5], but passes below since 2 is inside [0,10]. Bounds are inclusive, so boxes that
-        ' only touch still count.
-        If (dXMinTS1 >= dXMinTS2 And dXMinTS1 <= dXMaxTS2) Or (dXMaxTS1 >= dXMinTS2 And dXMaxTS1 <= dXMaxTS2) Then
-            If (dYMinTS1 >= dYMinTS2 And dYMinTS1 <= dYMaxTS2) Or (dYMaxTS1 >= dYMinTS2 And dYMaxTS1 <= dYMaxTS2) Then
-                If (dZMinTS1 >= dZMinTS2 And dZMinTS1 <= dZMaxTS2) Or (dZMaxTS1 >= dZMinTS2 And dZMaxTS1 <= dZMaxTS2) Then
+        ' Two boxes count as interfering when their ranges overlap on every axis, whichever box
+        ' holds the other's ends on each: box 1 [0,10] x [0,2] and box 2 [2,5] x [-5,5] cross.
+        ' Bounds are inclusive, so boxes that only touch still count.
+        If dXMinTS1 <= dXMaxTS2 And dXMaxTS1 >= dXMinTS2 Then
+            If dYMinTS1 <= dYMaxTS2 And dYMaxTS1 >= dYMinTS2 Then
+                If dZMinTS1 <= dZMaxTS2 And dZMaxTS1 >= dZMinTS2 Then
                     IsThereInterference = True
                     Exit Function
                 End If

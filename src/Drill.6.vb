@@ -173,8 +173,9 @@ Partial Public Class Drill
         On Error Resume Next
         Do
             ' Reset on each pass so that a failed tsid read under On Error Resume Next leaves 0
-            ' and ends the walk.
+            ' and ends the walk, and an error at one ancestor does not skip the later ones.
             lngParent = 0
+            Err.Clear()
 
             curObject = curObject.Parent
             lngParent = curObject.tsid

@@ -36,7 +36,10 @@ Partial Public Class Drill
                 getAndSuppressMultiHoles(pChildShapes.Item(i).ChildShapes, cArrayMHoles)
             Else
                 If pChildShapes.Item(i).InstanceShape.Type = triCompoundShape Then   'Parts gibts gar nicht mehr !, auf alle Fälle diese Baugruppen checken
+                    ' A check that fails resumes inside its Then block, so Err is read there first.
+                    Err.Clear()
                     If isShapeAMultiHole(pChildShapes.Item(i)) Then
+                        If Err.Number <> 0 Then Continue For
                         ' A multi-hole is suppressed and collected as a unit, and its children are
                         ' never searched, so holes nested inside it are not visited.
                         pChildShapes.Item(i).InstanceShape.Suppressed = True
@@ -127,7 +130,9 @@ Partial Public Class Drill
                 Else
                     If pChildShapes.Item(i).InstanceShape.Type > 0 Then    'alle Parts sind gemeint !!!
 
+                        Err.Clear()
                         If isShapeAnHoleDrill(pChildShapes.Item(i)) Then
+                            If Err.Number <> 0 Then Continue For
                             ' With bSuppress False, the same walk unsuppresses every found drill
                             ' hole, so one routine both hides and shows them.
                             If bSuppress Then

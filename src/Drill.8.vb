@@ -85,7 +85,7 @@ Partial Public Class Drill
     Private Sub UnsuppressInvalidElements(ByVal pChildShapes As Object)
         For i As Integer = 1 To pChildShapes.Count
             Dim objTShape As Object = pChildShapes.Item(i)
-            Dim strName As String = objTShape.instanceshape.name
+            Dim strName As String = "" & objTShape.instanceshape.name
             If strName.Contains("_SuppressedByIPRODrill_") Then
                 objTShape.instanceshape.name = strName.Replace("_SuppressedByIPRODrill_", "")
                 For j As Integer = 1 To objTShape.childshapes.count

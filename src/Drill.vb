@@ -282,6 +282,7 @@ Partial Public Class Drill
                         If m_bInterruptRequest Then
                             m_dlgDrillStatus.Close()
                             m_cCollTShapeDrill.Clear()
+                            m_cIZBaseApp.AttributeMgr.RemoveAttributeSet("DRILL_IS_ACTIVE")
                             Exit Sub
                         End If
 
@@ -292,6 +293,8 @@ Partial Public Class Drill
                         m_bInterruptRequest = True
                         m_bPRODrillIsWorking = False
                         m_dlgDrillStatus.Close()
+                        m_cCollTShapeDrill.Clear()
+                        m_cIZBaseApp.AttributeMgr.RemoveAttributeSet("DRILL_IS_ACTIVE")
                         Exit Sub
                     End If
                 Next

@@ -76,6 +76,20 @@ Public Class DrillEngineTests
         Assert.AreEqual(m_strExpected, m_cScene.AllHoles())
     End Sub
 
+    <TestCase(False)>
+    <TestCase(True)>
+    Public Sub ARunThatFailsKeepsTheHolesOfTheRunBefore(ByVal bPart As Boolean)
+        Dim cShape As HostShape = If(bPart, m_cScene.Side, m_cScene.App.ActivePage.Shape)
+        RunDrill(cShape)
+        ' An assembly without a name makes the drilling loop fail.
+        m_cScene.Cabinet.Name = Nothing
+
+        RunDrill(cShape)
+
+        m_cScene.Cabinet.Name = "Cabinet"
+        Assert.AreEqual(If(bPart, {m_strExpected(0)}, m_strExpected), m_cScene.AllHoles())
+    End Sub
+
     <Test>
     Public Sub ApplyDrillHolesDrillsTheGivenShapesThatItsDrillsReach()
         Dim cRightSide As HostShape = m_cScene.Cabinet.ChildShapes.Item(2)
@@ -88,13 +102,15 @@ Public Class DrillEngineTests
     <Test>
     Public Sub WhileOverlappingIsEvaluatedOnlyDrillsThatMeetThePartAreApplied()
         Utils.EvaluateOverlapping = True
+        ' A fourth drilling shape passes right through the left side.
+        ExampleScene.AddDrill(m_cScene.HingePart, "HWDRILL_4", -25, 20, 0, 30, 5, 5)
         Dim cDrill As New Drill
 
         cDrill.ApplyDrillHoles(m_cScene.HingePart, {m_cScene.Side, m_cScene.DoorPanel})
 
-        ' Without the check, all three drilling shapes are applied to both panels.
-        Assert.AreEqual(2, cDrill.NumHoles)
-        Assert.AreEqual(m_strExpected, m_cScene.AllHoles())
+        ' Without the check, all four drilling shapes are applied to both panels.
+        Assert.AreEqual(3, cDrill.NumHoles)
+        Assert.AreEqual({m_strExpected(0), "Left side: hole_HWDRILL_4 at (-7, 20, 590)", m_strExpected(1)}, m_cScene.AllHoles())
     End Sub
 
     <Test>
