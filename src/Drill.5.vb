@@ -222,6 +222,9 @@ Partial Public Class Drill
 
         Dim objShape As Object
 
+        ' Every run ends here, so the features that verifyChildrenFeatures put aside are restored
+        ' whether the run finished, was stopped or drilled a single part.
+        UnsuppressInvalidElements(m_objPage.shape.ChildShapes)
         If cMultiHoleArray.Count > 0 Then
             Try
                 ' Each hole is unsuppressed on its own, so one failure does not stop the rest.

@@ -112,8 +112,7 @@ Partial Public Class Drill
                     If objTChildShape.instanceshape.suppressed = False Then
                         ' The child features (solids) have them name changed, to differentiate it from other drills
                         objTChildShape.instanceshape.name = objTChildShape.instanceshape.name & "_SuppressedByIPRODrill_"
-                        ' the child feature is suppressed - dont worry about unsuppression... because usually this
-                        ' method is called after the drilling process, so the cylinders have to be removed from the part
+                        ' the child feature is suppressed; TerminateDrill unsuppresses it and gives its name back
                         objTChildShape.instanceshape.suppressed = True
                         bCheck = True
                     End If

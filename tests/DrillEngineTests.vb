@@ -63,17 +63,18 @@ Public Class DrillEngineTests
         Assert.AreEqual(m_strExpected, m_cScene.AllHoles())
     End Sub
 
-    <Test>
-    Public Sub FeaturesSuppressedForTheRunAreRestored()
+    <TestCase(False)>
+    <TestCase(True)>
+    Public Sub FeaturesSuppressedForTheRunAreRestored(ByVal bPart As Boolean)
         Dim cEdge As HostShape = m_cScene.Side.AddCompound("Edge")
         cEdge.AddSolid("Strip", 2, 500, 700)
 
-        RunDrill(m_cScene.App.ActivePage.Shape)
+        RunDrill(If(bPart, m_cScene.Side, m_cScene.App.ActivePage.Shape))
 
         Assert.AreEqual("Edge", cEdge.Name)
         Assert.IsFalse(cEdge.Suppressed)
         Assert.IsFalse(cEdge.ChildShapes.Item(1).Suppressed)
-        Assert.AreEqual(m_strExpected, m_cScene.AllHoles())
+        Assert.AreEqual(If(bPart, {m_strExpected(0)}, m_strExpected), m_cScene.AllHoles())
     End Sub
 
     <TestCase(False)>

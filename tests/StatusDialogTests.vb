@@ -36,10 +36,13 @@ Public Class StatusDialogTests
         cTimer.Start()
         Threading.Thread.Sleep(10)
         Dim cDrill As New Drill
+        Dim cEdge As HostShape = m_cScene.Side.AddCompound("Edge")
+        cEdge.AddSolid("Strip", 2, 500, 700)
 
         cDrill.StartDrillElaborationToTShape(m_cScene.App.ActivePage.Shape)
 
         Assert.IsEmpty(m_cScene.AllHoles())
+        Assert.AreEqual("Edge", cEdge.Name)
         Assert.IsFalse(cDrill.PRODrillIsWorking)
         Dim cDialog As dlgDrillStatus = StatusDialog()
         Assert.AreEqual(Global.SolraVex.My.Resources.SN_CLOSE, cDialog.btnCancel.Text)
