@@ -266,7 +266,7 @@ Public Class IPROUnits
             Case ICApiIronCAD.eZLengthUnit.Z_INCH
                 dblSceneLinScale = IPROUnits.SCALE_IN
             Case ICApiIronCAD.eZLengthUnit.Z_METER
-                dblSceneLinScale = 1
+                dblSceneLinScale = IPROUnits.SCALE_M
             Case ICApiIronCAD.eZLengthUnit.Z_MILLERMETER
                 dblSceneLinScale = IPROUnits.SCALE_MM
             Case ICApiIronCAD.eZLengthUnit.Z_YARD
@@ -279,7 +279,7 @@ Public Class IPROUnits
             Case ICApiIronCAD.eZAngleUnit.Z_DEGREE
                 dblSceneAngScale = IPROUnits.SCALE_DEG
             Case ICApiIronCAD.eZAngleUnit.Z_RADIAN
-                dblSceneAngScale = 1
+                dblSceneAngScale = IPROUnits.SCALE_RAD
         End Select
 
         'convert from given units to SI units
@@ -289,7 +289,7 @@ Public Class IPROUnits
             Case ICUnit.UNIT_CENTIMETERS
                 dblTempValueLin = dblValue * IPROUnits.SCALE_CM
             Case ICUnit.UNIT_METERS
-                dblTempValueLin = dblValue * 1
+                dblTempValueLin = dblValue * IPROUnits.SCALE_M
             Case ICUnit.UNIT_INCHES
                 dblTempValueLin = dblValue * IPROUnits.SCALE_IN
             Case ICUnit.UNIT_FEET
@@ -301,15 +301,15 @@ Public Class IPROUnits
                 dblTempValueLin = dblValue * dblSceneLinScale
             ' System length and angle units are treated as metres and radians, with a scale of 1.
             Case ICUnit.UNIT_SYSTEM_LENGTH_UNITS
-                dblTempValueLin = dblValue * 1
+                dblTempValueLin = dblValue * IPROUnits.SCALE_SYS_LENGTH
             Case ICUnit.UNIT_PAGEANGLEUNITS
                 dblTempValueAng = dblValue * dblSceneAngScale
             Case ICUnit.UNIT_DEGREES
                 dblTempValueAng = dblValue * IPROUnits.SCALE_DEG
             Case ICUnit.UNIT_RADIANS
-                dblTempValueAng = dblValue * 1
+                dblTempValueAng = dblValue * IPROUnits.SCALE_RAD
             Case ICUnit.UNIT_SYSTEM_ANGLE_UNITS
-                dblTempValueAng = dblValue * 1
+                dblTempValueAng = dblValue * IPROUnits.SCALE_SYS_ANGLE
 
         End Select
 
@@ -321,7 +321,7 @@ Public Class IPROUnits
             Case ICUnit.UNIT_CENTIMETERS
                 CalcConvertUnits = dblTempValueLin / IPROUnits.SCALE_CM
             Case ICUnit.UNIT_METERS
-                CalcConvertUnits = dblTempValueLin / 1
+                CalcConvertUnits = dblTempValueLin / IPROUnits.SCALE_M
             Case ICUnit.UNIT_INCHES
                 CalcConvertUnits = dblTempValueLin / IPROUnits.SCALE_IN
             Case ICUnit.UNIT_FEET
@@ -331,16 +331,16 @@ Public Class IPROUnits
             Case ICUnit.UNIT_PAGEUNITS
                 CalcConvertUnits = dblTempValueLin / dblSceneLinScale
             Case ICUnit.UNIT_SYSTEM_LENGTH_UNITS
-                CalcConvertUnits = dblTempValueLin / 1
+                CalcConvertUnits = dblTempValueLin / IPROUnits.SCALE_SYS_LENGTH
             ' Example: 1.5708 rad to UNIT_PAGEANGLEUNITS in a degree scene gives about 90.
             Case ICUnit.UNIT_PAGEANGLEUNITS
                 CalcConvertUnits = dblTempValueAng / dblSceneAngScale
             Case ICUnit.UNIT_DEGREES
                 CalcConvertUnits = dblTempValueAng / IPROUnits.SCALE_DEG
             Case ICUnit.UNIT_RADIANS
-                CalcConvertUnits = dblTempValueAng / 1
+                CalcConvertUnits = dblTempValueAng / IPROUnits.SCALE_RAD
             Case ICUnit.UNIT_SYSTEM_ANGLE_UNITS
-                CalcConvertUnits = dblTempValueAng / 1
+                CalcConvertUnits = dblTempValueAng / IPROUnits.SCALE_SYS_ANGLE
         End Select
 
     End Function
