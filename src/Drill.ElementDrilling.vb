@@ -1,8 +1,5 @@
 Imports System.Runtime.InteropServices
-Imports SolraVex.CIice
 Imports SolraVex.ElementGeometryCalculation
-Imports SolraVex.DrillCreationWizard
-Imports SolraVex.AddForeignObjectDlg
 
 Partial Public Class Drill
     'screen stuff

@@ -88,10 +88,6 @@ Partial Public Class Drill
                     Dim objTShapeDrill = m_cCollTShapeDrill(i)
                     Dim cPartDrilling As IZPart = XFormTShapeToIZElement(objTShapeDrill)
 
-                    Dim interferingIZPart As IZPart
-
-
-                    Dim collPartDrilled As Collection
                     Dim bInterference As Boolean = False
 
                     Dim collIntereferingIZParts As IZArray = Nothing
@@ -229,7 +225,6 @@ Partial Public Class Drill
 
         ' Every later page update uses the page of the drilling shape.
         m_objPage = objTShapeDrilling.instanceshape.page
-        Dim objApp As Object = m_objPage.application
 
         ' Nothing entries in the array are skipped.
         For lIndex As Integer = 0 To objTShapesToDrill.Length - 1

@@ -1,6 +1,5 @@
 Imports System.Runtime.InteropServices
 Imports SolraVex.Utils
-Imports SolraVex.Globals
 Imports interop.ICApiIronCAD
 Imports ICAOCommon
 
@@ -210,7 +209,6 @@ Partial Public Class Drill
 
     Private Function GetICMtrxTransformToGlobal(ByVal cIZElement As IZElement) As ICMatrix4d
         Dim cICMtrx As New ICMatrix4d
-        Dim dblDataArray(15) As Double
         Dim objDataArray As Object
         Dim cIZSceneElement As IZSceneElement
         Dim cIZM As IZMathMatrix
@@ -242,7 +240,6 @@ Partial Public Class Drill
 
     Private Function GetICMtrxTransformToParent(ByVal cIZElement As IZElement) As ICMatrix4d
         Dim cICMtrx As New ICMatrix4d
-        Dim dblDataArray(15) As Double
         Dim objDataArray As Object
         Dim cIZSceneElement As IZSceneElement
         Dim cIZM As ZMathMatrix
@@ -333,8 +330,6 @@ Partial Public Class Drill
 
         m_objPage.update()
 
-        Dim lCount As Integer
-        lCount = 0
         Dim i1 As Integer
         For i1 = 0 To m_cHoleShapes.Count - 1
             Dim cTShape1 As Object, cIZElem1 As IZElement
