@@ -102,10 +102,9 @@ Partial Public Class Drill
 
                     Try
                         ' per debug disabilitare il try catch solo per controllare che vada a buon fine la se_details lanciandolo solo dall'ai sebbene 
-                        Dim iZDrill As IZPart = cPartDrilling
                         ' If the interference check fails, only this drilling shape is skipped and
                         ' the rest of the list is still processed.
-                        iZDrill.CheckInterference(cTShapeIZelement, bInterference, collIntereferingIZParts)
+                        cPartDrilling.CheckInterference(cTShapeIZelement, bInterference, collIntereferingIZParts)
                     Catch ex As Exception
                         Continue For
                     End Try

@@ -351,10 +351,8 @@ Partial Public Class Drill
 
     Private Function AreAllDialogsOpen(ByVal objApp As Object) As Boolean
 
-        Dim DialogOpen As Boolean
-        'set to true since this implementation of Are all dialogs open causes the application to be stuck in DoDE_NewJoint method
-        DialogOpen = True
-        Return DialogOpen
+        'True since this implementation of Are all dialogs open causes the application to be stuck in DoDE_NewJoint method
+        Return True
     End Function
 
     Private Sub RemoveOldestDrillHoles(objTShapes As Object)

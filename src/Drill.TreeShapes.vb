@@ -128,10 +128,7 @@ Partial Public Class Drill
             Dim i As Integer = strTemp.IndexOf("#")
             ' Val reads the digits after the first "#" and stops at the first non-digit, so
             ' "Drill#12a" gives 12. A name without "#" gives 0.
-            Dim iDrillType1 As Integer = Val(strTemp.Substring(i + 1))
-            iDrillType = iDrillType1
-        Else
-
+            iDrillType = Val(strTemp.Substring(i + 1))
         End If
 
         Return iDrillType

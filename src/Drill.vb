@@ -73,9 +73,7 @@ Partial Public Class Drill
     ''' </summary>
     Public ReadOnly Property IC_HWND() As Integer
         Get
-            Dim objPageAP As Object
-            objPageAP = m_objPage.application
-            Return objPageAP.hwnd
+            Return m_objPage.application.hwnd
         End Get
     End Property
 
@@ -207,7 +205,6 @@ Partial Public Class Drill
         End If
 
         Dim objIZApp As Object
-        Dim objPageAP As Object
 
         objIZApp = pDragDropHook.application
         If Not AreAllDialogsOpen(objIZApp) Then
@@ -244,23 +241,20 @@ Partial Public Class Drill
         m_dlgDrillStatus.lblDrillCount.Text = My.Resources.Resources.SN_EVALUATEDRILLS
         m_dlgDrillStatus.lblHolesLabel.Visible = False
 
-        objPageAP = pDragDropHook.application
-        lHWND = objPageAP.hwnd
+        lHWND = objIZApp.hwnd
         objHWND = New Win32HWNDWrapper(lHWND)
         ' The same fallback as in the remove path. Without either interface, no drilling is done,
         ' but the closing progress and dialog steps below still run.
         On Error Resume Next
-        m_cIZBaseApp = objPageAP.ZIronCADApp
+        m_cIZBaseApp = objIZApp.ZIronCADApp
         If m_cIZBaseApp Is Nothing Then
-            m_cIZBaseApp = objPageAP.ZInovateApp
+            m_cIZBaseApp = objIZApp.ZInovateApp
         End If
         On Error GoTo 0
 
         'N.B. Call this method only in case of IC 6.x or later
         If Not m_cIZBaseApp Is Nothing Then
-            If Not m_cIZBaseApp Is Nothing Then
-                m_cIZBaseApp.AttributeMgr.CreateAttributeSet("DRILL_IS_ACTIVE")
-            End If
+            m_cIZBaseApp.AttributeMgr.CreateAttributeSet("DRILL_IS_ACTIVE")
             ' A new identifier is made for every run, so each run gets its own m_strIDDrilling
             ' value.
             m_strIDDrilling = Guid.NewGuid().ToString()
