@@ -236,19 +236,19 @@ Partial Public Class Drill
         ' work starts.
         System.Windows.Forms.Application.DoEvents()
 
-        Dim holeShapes As ArrayList
-        holeShapes = New ArrayList
+        Dim cMultiHoles As ArrayList
+        cMultiHoles = New ArrayList
 
-        ' holeShapes is filled here and handed to TerminateDrill on every exit path, including
+        ' cMultiHoles is filled here and handed to TerminateDrill on every exit path, including
         ' user interrupts.
-        getAndSuppressMultiHoles(pChildShapes, holeShapes)
+        getAndSuppressMultiHoles(pChildShapes, cMultiHoles)
         ' The extra parentheses pass pChildShapes as a value, so the callee cannot reassign the
         ' caller's variable even if its parameter is ByRef.
         SuppressDrillHoles((pChildShapes))
 
 
         If m_bInterruptRequest = True Then
-            TerminateDrill(holeShapes)
+            TerminateDrill(cMultiHoles)
             Exit Sub
         End If
 
@@ -322,7 +322,7 @@ Partial Public Class Drill
                         System.Windows.Forms.Application.DoEvents()
 
                         If m_bInterruptRequest = True Then
-                            TerminateDrill(holeShapes)
+                            TerminateDrill(cMultiHoles)
                             Exit Sub
                         End If
 
@@ -330,7 +330,7 @@ Partial Public Class Drill
 
 
                         If m_bInterruptRequest = True Then
-                            TerminateDrill(holeShapes)
+                            TerminateDrill(cMultiHoles)
                             Exit Sub
                         End If
 
@@ -487,7 +487,7 @@ Partial Public Class Drill
 
         ' Called once here on normal completion. The interrupt paths call it themselves and exit
         ' early.
-        TerminateDrill(holeShapes)
+        TerminateDrill(cMultiHoles)
 
         m_cHoleShapes.Clear()
 

@@ -26,10 +26,10 @@ Partial Public Class Drill
 
         cPartShapes = objTShape.ChildShapes
         Application.DoEvents()
-        'questo collezione contiene gli assiemi già processati in modo tale che il loro figlio no n venga rielaborato se già presente come doppione
-        Dim cCollAlreadyManagedParts As New ArrayList
+        'The multi-holes suppressed for the run: TerminateDrill unsuppresses them
+        Dim cMultiHoles As New ArrayList
 
-        getAndSuppressMultiHoles(cPartShapes, cCollAlreadyManagedParts)
+        getAndSuppressMultiHoles(cPartShapes, cMultiHoles)
 
         ''elimino eventuali vecchi fori prima di calcolare eventuali parti in interferenza
 
@@ -38,7 +38,7 @@ Partial Public Class Drill
         ' DoEvents lets queued UI messages run, so the interrupt flag is polled right after it and
         ' before any further model change.
         If m_bInterruptRequest Then
-            TerminateDrill(cCollAlreadyManagedParts)
+            TerminateDrill(cMultiHoles)
             Exit Sub
         End If
 
@@ -68,21 +68,21 @@ Partial Public Class Drill
                 Dim cTShapeIZelement As IZElement = XFormTShapeToIZElement(objTShape)
 
                 If cTShapeIZelement.GetStateStatus(eZElementState.Z_SUPPRESSED) Then ' è soppresso ike parametrico e non è in distinta
-                    TerminateDrill(cCollAlreadyManagedParts)
+                    TerminateDrill(cMultiHoles)
                     Exit Sub
                 End If
                 Application.DoEvents()
 
 
                 If m_bInterruptRequest Then 'aggiunto qui causa problema mainform invisibile e progressbar non visibile
-                    TerminateDrill(cCollAlreadyManagedParts)
+                    TerminateDrill(cMultiHoles)
                     Exit Sub
                 End If
 
                 For i = 1 To m_cCollTShapeDrill.Count
                     Application.DoEvents()
                     If m_bInterruptRequest Then 'aggiunto qui causa problema mainform invisibile e progressbar non visibile
-                        TerminateDrill(cCollAlreadyManagedParts)
+                        TerminateDrill(cMultiHoles)
                         Exit Sub
                     End If
                     Dim objTShapeDrill = m_cCollTShapeDrill(i)
@@ -210,7 +210,7 @@ Partial Public Class Drill
         m_clblStatus.Text = My.Resources.SN_UPDATING
         m_clblStatus.Owner.Refresh()
 
-        TerminateDrill(cCollAlreadyManagedParts)
+        TerminateDrill(cMultiHoles)
 
         m_cHoleShapes.Clear()
         cCollAlreadyTreatedID.Clear()

@@ -249,10 +249,10 @@ Partial Public Class Drill
 
         Dim scene1 As New ICAOCommon.SceneUtils
         Dim i As Integer
-        Dim arrSuppressedDrillHoles As New ArrayList
+        Dim arrSuppressedMultiHoles As New ArrayList
         ' Multi-holes are suppressed and collected first, and unsuppressed again at the end after
         ' the drill holes are gone.
-        getAndSuppressMultiHoles(pChildShapes, arrSuppressedDrillHoles)
+        getAndSuppressMultiHoles(pChildShapes, arrSuppressedMultiHoles)
         Dim arrDrillHoles As New ArrayList
 
         getDrillHoles(pChildShapes, arrDrillHoles, True)
@@ -283,11 +283,11 @@ Partial Public Class Drill
 
         Next
 
-        If arrSuppressedDrillHoles.Count > 0 Then
+        If arrSuppressedMultiHoles.Count > 0 Then
             Try
-                For i = arrSuppressedDrillHoles.Count - 1 To 0 Step -1
+                For i = arrSuppressedMultiHoles.Count - 1 To 0 Step -1
                     Try
-                        Dim oDrillShape As Object = arrSuppressedDrillHoles.Item(i)
+                        Dim oDrillShape As Object = arrSuppressedMultiHoles.Item(i)
                         ' Every collected multi-hole is unsuppressed here, whatever its state was
                         ' before.
                         oDrillShape.suppressed = False
@@ -299,7 +299,7 @@ Partial Public Class Drill
 
             End Try
 
-            arrSuppressedDrillHoles.Clear()
+            arrSuppressedMultiHoles.Clear()
 
         End If
 
