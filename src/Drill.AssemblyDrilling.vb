@@ -282,7 +282,7 @@ Partial Public Class Drill
         m_cListLinkedID = New Generic.List(Of Integer)
         GetListOfLinkedParts(elmInterferenceElement, m_cListLinkedID)
 
-        Dim setTSSuppress As New ArrayList
+        Dim cDrilledParts As New ArrayList
         m_cHoleShapes = New ArrayList
 
         ' An exception anywhere in the drilling loop abandons the remaining shapes. The
@@ -395,10 +395,10 @@ Partial Public Class Drill
                                     If izelmInterfenceCur.Type = eZElementType.Z_ELEMENT_ASSEMBLY Then
                                         'If is an assembly check all part in it.
 
-                                        Dim izelmInterfenceCurParent As IZElement = izDrillElement.GetParent
+                                        Dim cDrillingAssembly As IZElement = izDrillElement.GetParent
                                         ' An interfering assembly is expanded into its parts, and
                                         ' each part is checked again against the drilling part.
-                                        Dim partInAssembly As Generic.List(Of IZElement) = GetAllPartsInAssembly(izelmInterfenceCur, izelmInterfenceCurParent)
+                                        Dim partInAssembly As Generic.List(Of IZElement) = GetAllPartsInAssembly(izelmInterfenceCur, cDrillingAssembly)
 
                                         Dim findedElementInSubAssembly As IZArray = Nothing
 
@@ -433,7 +433,7 @@ Partial Public Class Drill
                                             If bInterferencePart = True Then
                                                 Debug.Print("PartToDrill : " & izPart.Name & "   DrillingElm: " & cDrillTSPart.instanceshape.name)
 
-                                                ElaborateDrillOnElement(izPart, cDrillTSPart, setTSSuppress)
+                                                ElaborateDrillOnElement(izPart, cDrillTSPart, cDrilledParts)
                                             End If
 
                                         Next ipArt
@@ -441,7 +441,7 @@ Partial Public Class Drill
 
                                     Else
                                         'If not is a subassembly.
-                                        ElaborateDrillOnElement(izelmInterfenceCur, cDrillTSPart, setTSSuppress)
+                                        ElaborateDrillOnElement(izelmInterfenceCur, cDrillTSPart, cDrilledParts)
                                     End If
 
 
@@ -491,7 +491,7 @@ Partial Public Class Drill
 
         m_cHoleShapes.Clear()
 
-        setTSSuppress.Clear()
+        cDrilledParts.Clear()
         m_clblStatus.Text = ""
         m_clblStatus.Owner.Refresh()
 

@@ -48,7 +48,7 @@ Partial Public Class Drill
         'Qui aggiungo la ricerca delle hole_hwdrill
         'Questa collezione deve essere dichiarata a parte porchè operando in MultiThreading può accadere che venga dichiarata automaticamente una soltanto
 
-        Dim cCollAlreadyTreatedID As New ArrayList
+        Dim cDrilledParts As New ArrayList
         m_cHoleShapes = New ArrayList
         m_cListLinkedID = New List(Of Integer)
         Dim bDrillFailed As Boolean = False
@@ -127,8 +127,8 @@ Partial Public Class Drill
                                     ' Questo codice non è il massimo in quanto disaggrega solo un assieme che è figlio diretto
                                     ' di un elmento 
                                     If lCount = 1 Then ' possibile trattamento doppioni
-                                        Dim objParentOftpParentId = iZEDrilling.GetParent
-                                        Dim collParts = GetAllPartsInAssembly(otp, objParentOftpParentId)
+                                        Dim cDrillingAssembly = iZEDrilling.GetParent
+                                        Dim collParts = GetAllPartsInAssembly(otp, cDrillingAssembly)
                                         Dim collIntereferingIZPartsExpanded As IZArray = Nothing
                                         For n = 0 To collParts.Count - 1
                                             Dim partx As IZElement = collParts.Item(n)
@@ -153,9 +153,9 @@ Partial Public Class Drill
                                                 End Try
                                                 If bInterference Then
 
-                                                    ' The same ID list is shared by every drilling shape
+                                                    ' The same list of drilled parts is shared by every drilling shape
                                                     ' in this call.
-                                                    ElaborateDrillOnElement(partx, objTShapeDrill, cCollAlreadyTreatedID)
+                                                    ElaborateDrillOnElement(partx, objTShapeDrill, cDrilledParts)
                                                 End If
 
 
@@ -165,7 +165,7 @@ Partial Public Class Drill
                                     End If
 
                                 Else
-                                    ElaborateDrillOnElement(otp, objTShapeDrill, cCollAlreadyTreatedID)
+                                    ElaborateDrillOnElement(otp, objTShapeDrill, cDrilledParts)
                                 End If
 
 
@@ -213,7 +213,7 @@ Partial Public Class Drill
         TerminateDrill(cMultiHoles)
 
         m_cHoleShapes.Clear()
-        cCollAlreadyTreatedID.Clear()
+        cDrilledParts.Clear()
         m_clblStatus.Text = ""
         m_clblStatus.Owner.Refresh()
     End Sub
