@@ -64,7 +64,7 @@ Partial Public Class Drill
     'Sub optimized for drill calculation on a single Element
 
     Private Function GetListOfLinkedParts(ByVal cIZElement As IZElement, ByVal cList As Generic.List(Of Integer))
-        Dim Cnt As IZElement
+        Dim cChild As IZElement
 
         ' Only assemblies and unknown-type roots are walked. A part passed directly adds nothing,
         ' so linked copies are found only below an assembly.
@@ -72,14 +72,14 @@ Partial Public Class Drill
             Or cIZElement.Type = eZElementType.Z_ELEMENT_UNKNOWN Then
 
             'if it is an assembly child elements are cycled
-            Cnt = cIZElement.GetFirstChild
-            Do While Cnt Is Nothing = False
+            cChild = cIZElement.GetFirstChild
+            Do While cChild Is Nothing = False
 
-                If Cnt.Type = eZElementType.Z_ELEMENT_ASSEMBLY Then
+                If cChild.Type = eZElementType.Z_ELEMENT_ASSEMBLY Then
                     'SubAssemblies
 
-                    If Cnt.GetStateStatus(eZElementState.Z_SUPPRESSED) = False Then
-                        Dim cIZSceneELement As IZSceneElement = CType(Cnt, IZSceneElement)
+                    If cChild.GetStateStatus(eZElementState.Z_SUPPRESSED) = False Then
+                        Dim cIZSceneELement As IZSceneElement = CType(cChild, IZSceneElement)
                         Dim objGetLinked = cIZSceneELement.GetInternallyLinkedElements
 
                         ' Only when an element has more than one linked copy: one copy is kept to
@@ -91,9 +91,9 @@ Partial Public Class Drill
                             ' index 0 is kept.
                             Dim iPosFirst As Integer = 0
                             For i As Integer = 0 To objGetLinked.length - 1
-                                Dim cZEmentTMP As IZElement = objGetLinked(i)
+                                Dim cLinkedElement As IZElement = objGetLinked(i)
 
-                                If IsElementOrParentSuppressed(cZEmentTMP) = False Then
+                                If IsElementOrParentSuppressed(cLinkedElement) = False Then
                                     iPosFirst = i
                                     Exit For
                                 End If
@@ -123,16 +123,16 @@ Partial Public Class Drill
                         ' Recurses into every unsuppressed sub-assembly, whether or not it has
                         ' linked copies. Suppressed sub-assemblies and their contents are never
                         ' listed.
-                        GetListOfLinkedParts(Cnt, cList)
+                        GetListOfLinkedParts(cChild, cList)
                     End If
 
-                ElseIf Cnt.Type = eZElementType.Z_ELEMENT_PART _
-                   Or Cnt.Type = eZElementType.Z_ELEMENT_SHEETMETAL_PART _
-                   Or Cnt.Type = eZElementType.Z_ELEMENT_FACET_PART Then
+                ElseIf cChild.Type = eZElementType.Z_ELEMENT_PART _
+                   Or cChild.Type = eZElementType.Z_ELEMENT_SHEETMETAL_PART _
+                   Or cChild.Type = eZElementType.Z_ELEMENT_FACET_PART Then
                     'internal links are checked
 
-                    If Cnt.GetStateStatus(eZElementState.Z_SUPPRESSED) = False Then
-                        Dim cIZSceneELement As IZSceneElement = CType(Cnt, IZSceneElement)
+                    If cChild.GetStateStatus(eZElementState.Z_SUPPRESSED) = False Then
+                        Dim cIZSceneELement As IZSceneElement = CType(cChild, IZSceneElement)
                         Dim objGetLinked As Object = cIZSceneELement.GetInternallyLinkedElements
 
                         ' The same rule as for sub-assemblies: all linked copies except the first
@@ -140,9 +140,9 @@ Partial Public Class Drill
                         If objGetLinked.length > 1 Then
                             Dim iPosFirst As Integer = 0
                             For i As Integer = 0 To objGetLinked.length - 1
-                                Dim cZEmentTMP As IZElement = objGetLinked(i)
+                                Dim cLinkedElement As IZElement = objGetLinked(i)
 
-                                If IsElementOrParentSuppressed(cZEmentTMP) = False Then
+                                If IsElementOrParentSuppressed(cLinkedElement) = False Then
                                     iPosFirst = i
                                     Exit For
                                 End If
@@ -170,7 +170,7 @@ Partial Public Class Drill
                     End If
 
                 End If
-                Cnt = cIZElement.GetNextChild
+                cChild = cIZElement.GetNextChild
             Loop
 
         End If
@@ -183,23 +183,23 @@ Partial Public Class Drill
             Return True
         End If
 
-        Dim Cnt As IZElement
-        Cnt = cIZElm.GetParent
+        Dim cParent As IZElement
+        cParent = cIZElm.GetParent
 
         ' Any COM error while climbing the tree ends the walk and the result is False, as if no
         ' parent were suppressed.
         Try
             Do While 1
 
-                If Cnt.GetStateStatus(eZElementState.Z_SUPPRESSED) Then
+                If cParent.GetStateStatus(eZElementState.Z_SUPPRESSED) Then
                     Return True
                 End If
 
                 'end of tree 
-                If Cnt.Type = 0 Then
+                If cParent.Type = 0 Then
                     Exit Do
                 Else
-                    Cnt = Cnt.GetParent
+                    cParent = cParent.GetParent
                 End If
 
                 If cIZElm.Id <= 0 Then

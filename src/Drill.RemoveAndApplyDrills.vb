@@ -9,7 +9,7 @@ Partial Public Class Drill
     Private Function RemoveUnusedDrillShapesFromPart(cTShapePart As Object, Optional strIDAssembly As String = "") As Integer
         Dim nChildCount As Integer
         Dim i As Integer
-        Dim b As SceneUtils = New SceneUtils
+        Dim objSceneUtils As SceneUtils = New SceneUtils
         Dim arlShapesToDelete As System.Collections.ArrayList = New System.Collections.ArrayList
         Dim j As Integer
 
@@ -57,7 +57,7 @@ Partial Public Class Drill
             ' stay suppressed.
             Try
                 For j = arlShapesToDelete.Count - 1 To 0 Step -1
-                    b.DeleteShape(arlShapesToDelete.Item(j))
+                    objSceneUtils.DeleteShape(arlShapesToDelete.Item(j))
                 Next
             Catch ex As Exception
 
@@ -68,7 +68,7 @@ Partial Public Class Drill
         arlShapesToDelete.Clear()
         arlShapesToDelete = Nothing
 
-        b = Nothing
+        objSceneUtils = Nothing
 
     End Function
 

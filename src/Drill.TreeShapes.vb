@@ -247,7 +247,7 @@ Partial Public Class Drill
     End Sub
     Private Sub deleteDrillHoles(ByVal pChildShapes As Object)
 
-        Dim scene1 As New ICAOCommon.SceneUtils
+        Dim objSceneUtils As New ICAOCommon.SceneUtils
         Dim i As Integer
         Dim arrSuppressedMultiHoles As New ArrayList
         ' Multi-holes are suppressed and collected first, and unsuppressed again at the end after
@@ -263,7 +263,7 @@ Partial Public Class Drill
                     ' Each delete is guarded on its own, so one failure does not stop the rest.
                     Try
                         Dim oDrillShape As Object = arrDrillHoles.Item(i)
-                        scene1.DeleteShape(oDrillShape.instanceshape)
+                        objSceneUtils.DeleteShape(oDrillShape.instanceshape)
                     Catch ex As Exception
 
                     End Try
