@@ -285,7 +285,7 @@ Partial Public Class Drill
                 Continue For
             End If
 
-            Dim objTHole As Object = objTPartToDrill.AddSubtractFeature(objTDrill, setDrillPositionNew(objTPartToDrill, objTDrill))
+            Dim objTHole As Object = objTPartToDrill.AddSubtractFeature(objTDrill, GetDrillPositionInPart(objTPartToDrill, objTDrill))
             objTHole.instanceshape.suppressed = True
             objTHole.instanceshape.name = "hole_" & objTDrill.instanceshape.name
 

@@ -3,7 +3,7 @@ Partial Public Class Drill
     ' ==========================================================================================================================
     ' New drill code (25/02/15)
     ' ==========================================================================================================================
-    Private Function setDrillPositionNew(ByVal objTreePartToDrill As Object, ByVal objTreeDrillingShape As Object) As interop.ICApiIronCAD.IZMathMatrix
+    Private Function GetDrillPositionInPart(ByVal objTreePartToDrill As Object, ByVal objTreeDrillingShape As Object) As interop.ICApiIronCAD.IZMathMatrix
 
         ' The result is the drilling shape's placement in the coordinate system of the part to
         ' drill. The shape's local position is first taken to global space, then every level above
