@@ -116,19 +116,19 @@ Partial Public Class Drill
                         If lCount > 0 Then
                             For t = 0 To lCount - 1  'dovrebbe essere 0
 
-                                Dim otp As IZElement = Nothing
-                                collIntereferingIZParts.Get(t, otp)
+                                Dim cInterferingElement As IZElement = Nothing
+                                collIntereferingIZParts.Get(t, cInterferingElement)
                                 'commenta se sotto il parametrico
-                                If otp.GetStateStatus(eZElementState.Z_SUPPRESSED) Then
+                                If cInterferingElement.GetStateStatus(eZElementState.Z_SUPPRESSED) Then
                                     Continue For
                                 End If
-                                Debug.Print(otp.Name)
-                                If otp.Type = eZElementType.Z_ELEMENT_ASSEMBLY Then
+                                Debug.Print(cInterferingElement.Name)
+                                If cInterferingElement.Type = eZElementType.Z_ELEMENT_ASSEMBLY Then
                                     ' Questo codice non è il massimo in quanto disaggrega solo un assieme che è figlio diretto
                                     ' di un elmento 
                                     If lCount = 1 Then ' possibile trattamento doppioni
                                         Dim cDrillingAssembly = iZEDrilling.GetParent
-                                        Dim collParts = GetAllPartsInAssembly(otp, cDrillingAssembly)
+                                        Dim collParts = GetAllPartsInAssembly(cInterferingElement, cDrillingAssembly)
                                         Dim collIntereferingIZPartsExpanded As IZArray = Nothing
                                         For n = 0 To collParts.Count - 1
                                             Dim partx As IZElement = collParts.Item(n)
@@ -165,7 +165,7 @@ Partial Public Class Drill
                                     End If
 
                                 Else
-                                    ElaborateDrillOnElement(otp, objTShapeDrill, cDrilledParts)
+                                    ElaborateDrillOnElement(cInterferingElement, objTShapeDrill, cDrilledParts)
                                 End If
 
 
