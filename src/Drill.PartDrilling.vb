@@ -153,8 +153,8 @@ Partial Public Class Drill
                                                 End Try
                                                 If bInterference Then
 
-                                                    ' The same list of drilled parts is shared by every drilling shape
-                                                    ' in this call.
+                                                    ' The same list of drilled parts is shared by every
+                                                    ' drilling shape in this call.
                                                     ElaborateDrillOnElement(partx, objTShapeDrill, cDrilledParts)
                                                 End If
 

@@ -351,7 +351,7 @@ Partial Public Class Drill
 
     Private Function AreAllDialogsOpen(ByVal objApp As Object) As Boolean
 
-        'True since this implementation of Are all dialogs open causes the application to be stuck in DoDE_NewJoint method
+        'set to true since this implementation of Are all dialogs open causes the application to be stuck in DoDE_NewJoint method
         Return True
     End Function
 
